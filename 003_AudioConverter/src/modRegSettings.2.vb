@@ -1,4 +1,4 @@
-Module modRegSettings
+Partial Module modRegSettings
 
     ''' <summary>
     ''' Values are stored per user under the application title and this section, so changing the
@@ -25,7 +25,7 @@ Module modRegSettings
             DefStr = IIf(DefaultVal, "1", "0")
 
             'Fetch value from registry...
-            Result = Trim(GetSetting(My.Application.Info.Title, REG_KEY_SETTINGS, KeyName, DefStr))
+            Result = Trim(Interaction.GetSetting(My.Application.Info.Title, REG_KEY_SETTINGS, KeyName, DefStr))
             ' Only a value that Val reads as 1 gives True; "True", "2" or an empty stored string
             ' all read as False.
             Setting = IIf(Val(Result) = 1, True, False)
@@ -48,7 +48,7 @@ Module modRegSettings
         Try
             ' Surrounding spaces are trimmed, so a saved string with leading or trailing spaces
             ' does not read back unchanged.
-            Result = Trim(GetSetting(My.Application.Info.Title, REG_KEY_SETTINGS, KeyName, DefaultStr))
+            Result = Trim(Interaction.GetSetting(My.Application.Info.Title, REG_KEY_SETTINGS, KeyName, DefaultStr))
             GetStringFromReg = Result
 
         Catch ex As Exception
@@ -71,7 +71,7 @@ Module modRegSettings
 
             'Save setting to the registry...
             SetStr = IIf(ItemValue, "1", "0")
-            SaveSetting(My.Application.Info.Title, REG_KEY_SETTINGS, KeyName, SetStr)
+            Interaction.SaveSetting(My.Application.Info.Title, REG_KEY_SETTINGS, KeyName, SetStr)
 
             ' return true since save successful
             SaveBoolToReg = True
@@ -90,7 +90,7 @@ Module modRegSettings
         Try
 
             'Save setting to the registry...
-            SaveSetting(My.Application.Info.Title, REG_KEY_SETTINGS, KeyName, ItemStr)
+            Interaction.SaveSetting(My.Application.Info.Title, REG_KEY_SETTINGS, KeyName, ItemStr)
 
             ' return true since save successful
             SaveStringToReg = True

@@ -10,7 +10,7 @@ Imports AudioConverterHelper
 ''' Settings live under one key in HKEY_CURRENT_USER. Every failure is traced and turned into False
 ''' or the caller's default, so callers never receive an exception from this module.
 ''' </summary>
-Module modRegSettings
+Partial Module modRegSettings
 
 
   '2.  You can't write to Local Machine because we do not run as an Administrator.  All writes go to
@@ -146,43 +146,5 @@ Module modRegSettings
 
   End Function
 
-
-  ''' <summary>
-  ''' This function will attempt to retrieve a Boolean Setting from the resgistry.  It looks in the
-  ''' HKEY_CURRENT_USER area.  If the User key has a value for this setting, then the User's
-  ''' value is returned.  If the User does not have a value for this setting, then the default
-  ''' value will be returned.
-  ''' </summary>
-  ''' <param name="ParamName">Name of Setting to Read from Registry</param>
-  ''' <param name="DefaultValue">Value to return if no setting is found</param>
-  ''' <returns></returns>
-  ''' <remarks></remarks>
-  Public Function GetBoolFromReg(ByVal ParamName As String, ByVal DefaultValue As Boolean) As Boolean
-    Try
-      Dim IntDefault As Integer
-
-      ' Booleans are stored as 0 or 1, so the default is put into that form before the lookup.
-      If DefaultValue = False Then
-        IntDefault = 0
-      Else
-        IntDefault = 1
-      End If
-
-
-      ' Any nonzero value counts as True; for example, a stored 2 reads as True. A value CInt
-      ' cannot convert falls to the Catch and returns DefaultValue.
-      Dim nSetting As Integer = CInt(GetSetting(ParamName, IntDefault))
-      If nSetting = 0 Then
-        Return False
-      Else
-        Return True
-      End If
-
-    Catch ex As Exception
-      Trace.WriteLine("ERROR: " & ex.ToString)
-      Return DefaultValue
-    End Try
-
-  End Function
 
 End Module
