@@ -241,7 +241,7 @@ Public Class frmMain
                 'Add this item to our list...
                 lv1.Items.Add(item)
                 ' Scrolls the list so the newest result stays visible.
-                lv1.TopItem = item
+                item.EnsureVisible()
 
                 'Resize our status filed to fix largest item...
                 lv1.Columns(chStatus.Index).Width = -2
