@@ -1,3 +1,5 @@
+using System;
+using System.IO;
 using Xunit;
 
 namespace Parts.Tests
@@ -30,6 +32,49 @@ namespace Parts.Tests
             string output;
             Assert.Equal(1, ProgramRunner.Run(Cmd, "-s sound.wav -d SOUND.WAV", out output));
             Assert.Equal("Source File must be different from Destination File", output);
+        }
+
+        [Fact]
+        public void Convert_WritesAn8000HzMono8BitULawWave()
+        {
+            string folder = ProgramRunner.NewFolder();
+            string source = ProgramRunner.MakeWave(folder, "in.wav");
+            string destination = Path.Combine(folder, "out.wav");
+            string output;
+
+            Assert.Equal(0, ProgramRunner.Run(Cmd, "-s \"" + source + "\" -d \"" + destination + "\"", out output));
+
+            byte[] header = File.ReadAllBytes(destination);
+            int fmt = System.Text.Encoding.ASCII.GetString(header, 0, 64).IndexOf("fmt ", StringComparison.Ordinal);
+            Assert.Equal(7, BitConverter.ToInt16(header, fmt + 8));      // u-law
+            Assert.Equal(1, BitConverter.ToInt16(header, fmt + 10));     // channels
+            Assert.Equal(8000, BitConverter.ToInt32(header, fmt + 12));  // sample rate
+            Assert.Equal(8, BitConverter.ToInt16(header, fmt + 22));     // bits per sample
+        }
+
+        [Fact]
+        public void ConvertWithProcessing_UsesTheShippedSettings()
+        {
+            string folder = ProgramRunner.NewFolder();
+            string source = ProgramRunner.MakeWave(folder, "in.wav");
+            string destination = Path.Combine(folder, "out.wav");
+            string output;
+
+            Assert.Equal(0, ProgramRunner.Run(Cmd, "-s \"" + source + "\" -d \"" + destination + "\" -p", out output));
+            Assert.Equal("", output);
+            Assert.True(File.Exists(destination));
+        }
+
+        [Fact]
+        public void SourceThatIsNotAudio_PrintsSoxMessageAfterItsFirstColon()
+        {
+            string folder = ProgramRunner.NewFolder();
+            string source = Path.Combine(folder, "text.wav");
+            File.WriteAllText(source, "not audio");
+            string output;
+
+            Assert.Equal(1, ProgramRunner.Run(Cmd, "-s \"" + source + "\" -d \"" + Path.Combine(folder, "out.wav") + "\"", out output));
+            Assert.Equal("can't open input file `" + source + "': WAVE: RIFF header not found", output);
         }
     }
 }

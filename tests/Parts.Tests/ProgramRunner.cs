@@ -7,7 +7,8 @@ using System.IO;
 namespace Parts.Tests
 {
     /// <summary>
-    /// Runs a program built beside the tests the way its users run it: mono on the exe.
+    /// Runs the programs built beside the tests the way their users run them (mono on the exe),
+    /// and makes the sound files the tests convert.
     /// </summary>
     internal static class ProgramRunner
     {
@@ -16,9 +17,9 @@ namespace Parts.Tests
             get { return AppDomain.CurrentDomain.BaseDirectory; }
         }
 
-        internal static Process Start(string exe, string args)
+        internal static Process Start(string program, string args)
         {
-            var info = new ProcessStartInfo("mono", "\"" + Path.Combine(OutputFolder, exe) + "\" " + args);
+            var info = new ProcessStartInfo(program, args);
             info.UseShellExecute = false;
             info.RedirectStandardOutput = true;
             return Process.Start(info);
@@ -26,12 +27,38 @@ namespace Parts.Tests
 
         internal static int Run(string exe, string args, out string output)
         {
-            using (Process process = Start(exe, args))
+            using (Process process = Start("mono", "\"" + Path.Combine(OutputFolder, exe) + "\" " + args))
             {
                 output = process.StandardOutput.ReadToEnd();
                 process.WaitForExit();
                 return process.ExitCode;
             }
+        }
+
+        internal static string NewFolder()
+        {
+            return Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "ac-test-" + Guid.NewGuid().ToString("N"))).FullName;
+        }
+
+        /// <summary>One second of a 440 Hz tone, 44100 Hz stereo, made by sox.</summary>
+        internal static string MakeWave(string folder, string name)
+        {
+            return Wait(Path.Combine(folder, name), "sox", "-n -r 44100 -c 2 \"{0}\" synth 1 sine 440");
+        }
+
+        /// <summary>A named pipe that streams a wave file until its reader stops (EndlessWave.sh).</summary>
+        internal static string MakeEndlessWave(string folder)
+        {
+            return Wait(Path.Combine(folder, "endless.wav"), "sh", "\"" + Path.Combine(OutputFolder, "EndlessWave.sh") + "\" \"{0}\"");
+        }
+
+        private static string Wait(string file, string program, string args)
+        {
+            using (Process process = Start(program, string.Format(args, file)))
+            {
+                process.WaitForExit();
+            }
+            return file;
         }
     }
 }
