@@ -17,21 +17,41 @@ namespace Parts.Tests
             get { return AppDomain.CurrentDomain.BaseDirectory; }
         }
 
-        internal static Process Start(string program, string args)
+        /// <summary>Starts a program with its output redirected; preload names a library built beside the tests.</summary>
+        internal static Process Start(string program, string args, string preload = null)
         {
             var info = new ProcessStartInfo(program, args);
             info.UseShellExecute = false;
             info.RedirectStandardOutput = true;
+            // An input of their own: script, for one, ends at once when the tests have none.
+            info.RedirectStandardInput = true;
+            if (preload != null) info.EnvironmentVariables["LD_PRELOAD"] = Path.Combine(OutputFolder, preload);
             return Process.Start(info);
         }
 
-        internal static int Run(string exe, string args, out string output)
+        internal static string MonoArgs(string exe, string args)
         {
-            using (Process process = Start("mono", "\"" + Path.Combine(OutputFolder, exe) + "\" " + args))
+            return "\"" + Path.Combine(OutputFolder, exe) + "\" " + args;
+        }
+
+        internal static int Run(string exe, string args, out string output, string preload = null)
+        {
+            using (Process process = Start("mono", MonoArgs(exe, args), preload))
             {
                 output = process.StandardOutput.ReadToEnd();
                 process.WaitForExit();
                 return process.ExitCode;
+            }
+        }
+
+        /// <summary>The ids of the processes whose command line matches the pattern, as pgrep -f lists them.</summary>
+        internal static string Pids(string pattern)
+        {
+            using (Process process = Start("pgrep", "-f \"" + pattern + "\""))
+            {
+                string output = process.StandardOutput.ReadToEnd();
+                process.WaitForExit();
+                return output.Trim();
             }
         }
 

@@ -1,0 +1,60 @@
+using System.Diagnostics;
+using System.IO;
+using System.Threading;
+using Xunit;
+
+namespace Parts.Tests
+{
+    public class CloseConsoleTests
+    {
+        private const string Close = "CloseConsole.exe";
+        private const string Kernel32 = "libkernel32.so";
+
+        [Theory]
+        [InlineData("abc")]
+        [InlineData("0")]
+        public void NonNumericOrZeroProcess_Exits1(string args)
+        {
+            string output;
+            Assert.Equal(1, ProgramRunner.Run(Close, args, out output, Kernel32));
+        }
+
+        [Fact]
+        public void LiveProcess_ReceivesTheInterrupt()
+        {
+            using (Process target = ProgramRunner.Start("sh", "-c 'trap \"echo interrupted; exit 0\" INT; echo ready; while :; do sleep 0.1; done'"))
+            {
+                Assert.Equal("ready", target.StandardOutput.ReadLine());
+                string output;
+
+                Assert.Equal(0, ProgramRunner.Run(Close, target.Id.ToString(), out output, Kernel32));
+
+                Assert.Equal("interrupted", target.StandardOutput.ReadLine());
+                Assert.True(target.WaitForExit(5000));
+            }
+        }
+
+        [Fact]
+        public void AudioConverterCmdInATerminal_StopsItsConversion()
+        {
+            string folder = ProgramRunner.NewFolder();
+            string convert = "exec mono " + ProgramRunner.MonoArgs("AudioConverterCmd.exe", "-s " + ProgramRunner.MakeEndlessWave(folder) + " -d " + folder + "/out.wav");
+            // script gives the converter a terminal: Mono raises CancelKeyPress on SIGINT only there.
+            using (Process terminal = ProgramRunner.Start("script", "-qec '" + convert + "' /dev/null"))
+            {
+                for (int i = 0; i < 100 && ProgramRunner.Pids("^sox .*" + folder) == ""; i++)
+                {
+                    Thread.Sleep(100);
+                }
+                string output;
+
+                Assert.Equal(0, ProgramRunner.Run(Close, ProgramRunner.Pids("^mono .*" + folder), out output, Kernel32));
+
+                Assert.Contains("File conversion was aborted", terminal.StandardOutput.ReadToEnd());
+                terminal.WaitForExit();
+                Assert.Equal(1, terminal.ExitCode);
+                Assert.Equal("", ProgramRunner.Pids("^sox .*" + folder));
+            }
+        }
+    }
+}
