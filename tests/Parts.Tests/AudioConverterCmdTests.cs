@@ -34,17 +34,22 @@ namespace Parts.Tests
             Assert.Equal("Source File must be different from Destination File", output);
         }
 
+        /// <summary>Converts the source into out.wav in the same folder.</summary>
+        private static int Convert(string source, string switches, out string output)
+        {
+            string destination = Path.Combine(Path.GetDirectoryName(source), "out.wav");
+            return ProgramRunner.Run(Cmd, "-s \"" + source + "\" -d \"" + destination + "\"" + switches, out output);
+        }
+
         [Fact]
         public void Convert_WritesAn8000HzMono8BitULawWave()
         {
-            string folder = ProgramRunner.NewFolder();
-            string source = ProgramRunner.MakeWave(folder, "in.wav");
-            string destination = Path.Combine(folder, "out.wav");
+            string source = ProgramRunner.MakeWave(ProgramRunner.NewFolder(), "in.wav");
             string output;
 
-            Assert.Equal(0, ProgramRunner.Run(Cmd, "-s \"" + source + "\" -d \"" + destination + "\"", out output));
+            Assert.Equal(0, Convert(source, "", out output));
 
-            byte[] header = File.ReadAllBytes(destination);
+            byte[] header = File.ReadAllBytes(Path.Combine(Path.GetDirectoryName(source), "out.wav"));
             int fmt = System.Text.Encoding.ASCII.GetString(header, 0, 64).IndexOf("fmt ", StringComparison.Ordinal);
             Assert.Equal(7, BitConverter.ToInt16(header, fmt + 8));      // u-law
             Assert.Equal(1, BitConverter.ToInt16(header, fmt + 10));     // channels
@@ -55,25 +60,22 @@ namespace Parts.Tests
         [Fact]
         public void ConvertWithProcessing_UsesTheShippedSettings()
         {
-            string folder = ProgramRunner.NewFolder();
-            string source = ProgramRunner.MakeWave(folder, "in.wav");
-            string destination = Path.Combine(folder, "out.wav");
+            string source = ProgramRunner.MakeWave(ProgramRunner.NewFolder(), "in.wav");
             string output;
 
-            Assert.Equal(0, ProgramRunner.Run(Cmd, "-s \"" + source + "\" -d \"" + destination + "\" -p", out output));
+            Assert.Equal(0, Convert(source, " -p", out output));
             Assert.Equal("", output);
-            Assert.True(File.Exists(destination));
+            Assert.True(File.Exists(Path.Combine(Path.GetDirectoryName(source), "out.wav")));
         }
 
         [Fact]
         public void SourceThatIsNotAudio_PrintsSoxMessageAfterItsFirstColon()
         {
-            string folder = ProgramRunner.NewFolder();
-            string source = Path.Combine(folder, "text.wav");
+            string source = Path.Combine(ProgramRunner.NewFolder(), "text.wav");
             File.WriteAllText(source, "not audio");
             string output;
 
-            Assert.Equal(1, ProgramRunner.Run(Cmd, "-s \"" + source + "\" -d \"" + Path.Combine(folder, "out.wav") + "\"", out output));
+            Assert.Equal(1, Convert(source, "", out output));
             Assert.Equal("can't open input file `" + source + "': WAVE: RIFF header not found", output);
         }
     }
