@@ -65,10 +65,9 @@ Public Class WindowTests
     Return m_Form
   End Function
 
-  Private Function Queue(ParamArray files() As String) As frmMain
+  Private Sub Queue(ParamArray files() As String)
     AudioFileHandler.AddCommandLineFiles(New ReadOnlyCollection(Of String)(files), "")
-    Return m_Form
-  End Function
+  End Sub
 
   ''' <summary>Raises the list's DragDrop event with a FileDrop of these paths.</summary>
   Private Sub Drop(ParamArray files() As String)
