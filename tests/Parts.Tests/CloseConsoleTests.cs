@@ -1,5 +1,4 @@
 using System.Diagnostics;
-using System.Threading;
 using Xunit;
 
 namespace Parts.Tests
@@ -36,24 +35,11 @@ namespace Parts.Tests
         [Fact]
         public void AudioConverterCmdInATerminal_StopsItsConversion()
         {
-            string folder = ProgramRunner.NewFolder();
-            string convert = "exec mono " + ProgramRunner.MonoArgs("AudioConverterCmd.exe", "-s " + ProgramRunner.MakeEndlessWave(folder) + " -d " + folder + "/out.wav");
-            // script gives the converter a terminal: Mono raises CancelKeyPress on SIGINT only there.
-            using (Process terminal = ProgramRunner.Start("script", "-qec '" + convert + "' /dev/null"))
+            ProgramRunner.InterruptConversionInATerminal(pid =>
             {
-                for (int i = 0; i < 100 && ProgramRunner.Pids("^sox .*" + folder) == ""; i++)
-                {
-                    Thread.Sleep(100);
-                }
                 string output;
-
-                Assert.Equal(0, ProgramRunner.Run(Close, ProgramRunner.Pids("^mono .*" + folder), out output, Kernel32));
-
-                Assert.Contains("File conversion was aborted", terminal.StandardOutput.ReadToEnd());
-                terminal.WaitForExit();
-                Assert.Equal(1, terminal.ExitCode);
-                Assert.Equal("", ProgramRunner.Pids("^sox .*" + folder));
-            }
+                Assert.Equal(0, ProgramRunner.Run(Close, pid, out output, Kernel32));
+            });
         }
     }
 }

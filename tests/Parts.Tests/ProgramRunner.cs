@@ -1,6 +1,8 @@
 using System;
 using System.Diagnostics;
 using System.IO;
+using System.Threading;
+using Xunit;
 
 [assembly: Xunit.CollectionBehavior(DisableTestParallelization = true)]
 
@@ -70,6 +72,32 @@ namespace Parts.Tests
         internal static string MakeEndlessWave(string folder)
         {
             return Wait(Path.Combine(folder, "endless.wav"), "sh", "\"" + Path.Combine(OutputFolder, "EndlessWave.sh") + "\" \"{0}\"");
+        }
+
+        /// <summary>
+        /// Runs AudioConverterCmd in a terminal of its own on an endless wave, hands its pid to interrupt
+        /// once its sox runs, and checks that it then prints "File conversion was aborted", exits 1 and
+        /// leaves no sox running.
+        /// </summary>
+        internal static void InterruptConversionInATerminal(Action<string> interrupt)
+        {
+            string folder = NewFolder();
+            string convert = "exec mono " + MonoArgs("AudioConverterCmd.exe", "-s " + MakeEndlessWave(folder) + " -d " + folder + "/out.wav");
+            // script gives the converter a terminal: Mono raises CancelKeyPress on SIGINT only there.
+            using (Process terminal = Start("script", "-qec '" + convert + "' /dev/null"))
+            {
+                for (int i = 0; i < 100 && Pids("^sox .*" + folder) == ""; i++)
+                {
+                    Thread.Sleep(100);
+                }
+
+                interrupt(Pids("^mono .*" + folder));
+
+                Assert.Contains("File conversion was aborted", terminal.StandardOutput.ReadToEnd());
+                terminal.WaitForExit();
+                Assert.Equal(1, terminal.ExitCode);
+                Assert.Equal("", Pids("^sox .*" + folder));
+            }
         }
 
         private static string Wait(string file, string program, string args)
