@@ -34,6 +34,14 @@ namespace Parts.Tests
             Assert.Equal("Source File must be different from Destination File", output);
         }
 
+        [Fact]
+        public void CtrlCInItsTerminal_AbortsTheConversion()
+        {
+            // A terminal's Ctrl+C interrupts its whole foreground process group, as this kill does.
+            ProgramRunner.InterruptConversionInATerminal(pid =>
+                ProgramRunner.Start("sh", "-c 'kill -INT -$(ps -o pgid= -p " + pid + " | tr -d \" \")'").WaitForExit());
+        }
+
         /// <summary>Converts the source into out.wav in the same folder.</summary>
         private static int Convert(string source, string switches, out string output)
         {
