@@ -57,8 +57,9 @@ namespace CloseConsole
                                 // Process group 0 sends the event to every process sharing the
                                 // attached console, which includes this one, so the handler must
                                 // already be registered or this program would be interrupted too.
+                                // The event arrives after the call returns, so the handler stays
+                                // registered until this program exits.
                                 success = GenerateConsoleCtrlEvent((uint)ConsoleCtrlEvent.CTRL_C, 0);
-                                Console.CancelKeyPress -= new ConsoleCancelEventHandler(CancelHandler);
                             }
                         }
                     }
