@@ -149,6 +149,9 @@ namespace AudioConverterHelper
                         myProc.StartInfo.RedirectStandardError = true;
                         myProc.StartInfo.UseShellExecute = false;
                         myProc.Start();
+                        // Standard error is drained while the process runs, so that output larger
+                        // than the pipe cannot block the process before it exits.
+                        var errorText = myProc.StandardError.ReadToEndAsync();
                         // The process is polled every 500 ms so that an abort set by the caller is
                         // noticed within about half a second.
                         while (!myFinished)
@@ -191,7 +194,7 @@ namespace AudioConverterHelper
                         {
                             int ExitCode;
                             // A zero exit code is the only signal of success. Standard error is
-                            // read only when the code is nonzero.
+                            // used only when the code is nonzero.
                             ExitCode = myProc.ExitCode;
 
                             // If the file was converted, use the success value, and notify calling object
@@ -203,11 +206,10 @@ namespace AudioConverterHelper
                             }
                             else
                             {
-                                // Standard error is read after the process has exited. The process
-                                // is not drained while it runs, so very large error output could
-                                // fill the pipe before exit.
+                                // Standard error was drained while the process ran; Result gives
+                                // all of it.
                                 myOut = myProc.StandardError;
-                                ErrMsg = myOut.ReadToEnd();
+                                ErrMsg = errorText.Result;
                                 ErrMsg = TrimResultMsg(ErrMsg);
                                 myOut.Close();
                                 myOut.Dispose();
