@@ -36,14 +36,17 @@ Partial Module modRegSettings
       ' CreateSubKey opens the key or creates the whole path if it is missing, so the first save
       ' for a user also creates the key.
       regKey = Registry.CurrentUser.CreateSubKey(SETTING_ROOT)
-      If (regKey Is Nothing) Then
+      ' Using closes the key whether SetValue succeeds or throws.
+      Using regKey
+        If (regKey Is Nothing) Then
 
-      Else
-        ' SetValue picks the registry type from the .NET type: an Integer is stored as a DWORD,
-        ' and most other values are stored as strings.
-        regKey.SetValue(ParamName, Value)
-        SaveSetting = True
-      End If
+        Else
+          ' SetValue picks the registry type from the .NET type: an Integer is stored as a DWORD,
+          ' and most other values are stored as strings.
+          regKey.SetValue(ParamName, Value)
+          SaveSetting = True
+        End If
+      End Using
 
 
       Return SaveSetting
