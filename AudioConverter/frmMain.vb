@@ -67,14 +67,14 @@ Public Class frmMain
             'Persist window state to registry...
             If Me.WindowState <> FormWindowState.Minimized Then
                 'Save the window state...
-                SaveStringToReg("MainWinState", Me.WindowState)
+                SaveStringToReg(REG_KEY_MAIN_STATE, Me.WindowState)
                 ' Bounds are saved only in the Normal state, so maximized bounds never overwrite
                 ' the restore size. A minimized window saves nothing at all.
                 If Me.WindowState <> FormWindowState.Maximized Then
-                    SaveStringToReg("MainLeft", Me.Left)
-                    SaveStringToReg("MainTop", Me.Top)
-                    SaveStringToReg("MainWidth", Me.Width)
-                    SaveStringToReg("MainHeight", Me.Height)
+                    SaveStringToReg(REG_KEY_MAIN_LEFT, Me.Left)
+                    SaveStringToReg(REG_KEY_MAIN_TOP, Me.Top)
+                    SaveStringToReg(REG_KEY_MAIN_WIDTH, Me.Width)
+                    SaveStringToReg(REG_KEY_MAIN_HEIGHT, Me.Height)
                 End If
             End If
 
@@ -96,7 +96,7 @@ Public Class frmMain
     Private Sub chkProcess_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkProcess.CheckedChanged
         Try
             If Not m_FormClosing Then
-                SaveBoolToReg("ProcessAudio", chkProcess.Checked)
+                SaveBoolToReg(REG_KEY_PROCESS_AUDIO, chkProcess.Checked)
             End If
         Catch ex As Exception
             Trace.WriteLine(ex.ToString())
@@ -318,7 +318,7 @@ Public Class frmMain
                 chkProcess.Visible = True
                 ' Setting Checked raises CheckedChanged, which writes the same value back to the
                 ' registry.
-                chkProcess.Checked = GetBoolFromReg("ProcessAudio", True)
+                chkProcess.Checked = GetBoolFromReg(REG_KEY_PROCESS_AUDIO, REG_DEF_PROCESS_AUDIO)
                 msg &= vbCrLf & "Enable the 'Process Audio' check to optimize audio levels."
             End If
             lblMsg.Text = msg
@@ -339,12 +339,12 @@ Public Class frmMain
             Me.MinimumSize = New Size(Me.Width, PanelControls.Height * 4)
 
             'Get saved form positions...
-            Me.Width = GetStringFromReg("MainWidth", Me.Width)
-            Me.Height = GetStringFromReg("MainHeight", Me.Height)
+            Me.Width = GetStringFromReg(REG_KEY_MAIN_WIDTH, Me.Width)
+            Me.Height = GetStringFromReg(REG_KEY_MAIN_HEIGHT, Me.Height)
             ' By default the form is centred. Example: on a 1920-wide screen, a 760-wide form gets
             ' Left = (1920 - 760) / 2 = 580.
-            Left = GetStringFromReg("MainLeft", (Screen.PrimaryScreen.Bounds.Width - Me.Width) / 2)
-            Top = GetStringFromReg("MainTop", (Screen.PrimaryScreen.Bounds.Height - Me.Height) / 2)
+            Left = GetStringFromReg(REG_KEY_MAIN_LEFT, (Screen.PrimaryScreen.Bounds.Width - Me.Width) / 2)
+            Top = GetStringFromReg(REG_KEY_MAIN_TOP, (Screen.PrimaryScreen.Bounds.Height - Me.Height) / 2)
 
             ' Only the primary screen is checked, so a window saved on a monitor left of or above
             ' it is reset to 0.
@@ -354,7 +354,7 @@ Public Class frmMain
             Me.Left = Left
             Me.Top = Top
             ' 0 is Normal. Minimized is never saved, so it is never restored.
-            Me.WindowState = GetStringFromReg("MainWinState", 0)
+            Me.WindowState = GetStringFromReg(REG_KEY_MAIN_STATE, 0)
 
             'Just in case a column got clobbered...
             lv1.Columns(chStatus.Index).Width = -2

@@ -148,7 +148,7 @@ Namespace My
 
         If Len(PROCESS_SETTINGS) > 0 Then
 
-          Dim showMenu As Boolean = modRegSettings.GetBoolFromReg("ProcessAudio", True)
+          Dim showMenu As Boolean = modRegSettings.GetBoolFromReg(modRegSettings.REG_KEY_PROCESS_AUDIO, modRegSettings.REG_DEF_PROCESS_AUDIO)
 
           If showMenu = True Then
             result = PROCESS_SETTINGS
