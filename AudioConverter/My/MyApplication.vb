@@ -148,9 +148,9 @@ Namespace My
 
         If Len(PROCESS_SETTINGS) > 0 Then
 
-          Dim showMenu As Boolean = modRegSettings.GetBoolFromReg(modRegSettings.REG_KEY_PROCESS_AUDIO, modRegSettings.REG_DEF_PROCESS_AUDIO)
+          Dim processAudio As Boolean = modRegSettings.GetBoolFromReg(modRegSettings.REG_KEY_PROCESS_AUDIO, modRegSettings.REG_DEF_PROCESS_AUDIO)
 
-          If showMenu = True Then
+          If processAudio = True Then
             result = PROCESS_SETTINGS
           End If
 
