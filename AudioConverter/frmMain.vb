@@ -1,5 +1,4 @@
 Imports AudioConverter.modGlobal
-Imports AudioConverterHelper.clsFileHandler
 
 Public Class frmMain
     ''' <summary>
