@@ -125,7 +125,7 @@ namespace AudioConverterCmd {
 			} finally {
 				// Runs even after an exception, so failures always yield the failure code; showing
 				// usage leaves bSuccess false.
-				Environment.ExitCode = Conversions.ToInteger(Interaction.IIf(bSuccess, SUCCESS_EXIT_CODE, FAILURE_EXIT_CODE));
+				Environment.ExitCode = bSuccess ? SUCCESS_EXIT_CODE : FAILURE_EXIT_CODE;
 			}
 		}
 

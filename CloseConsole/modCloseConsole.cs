@@ -39,7 +39,7 @@ namespace CloseConsole
 
                 if (cmdArgs.Count > 0 && Versioned.IsNumeric(cmdArgs[0]))
                 {
-                    UInt32 processId = (UInt32)Conversions.ToUInteger(cmdArgs[0]);
+                    UInt32 processId = Conversions.ToUInteger(cmdArgs[0]);
 
                     // Zero is rejected because it names no single process to attach to.
                     if (processId > 0)
@@ -72,7 +72,7 @@ namespace CloseConsole
             finally
             {
                 // Exit code 0 only when the event was sent; any failure or exception gives 1.
-                System.Environment.ExitCode = (int)(success ? SUCCESS_EXIT_CODE : FAILURE_EXIT_CODE);
+                System.Environment.ExitCode = success ? SUCCESS_EXIT_CODE : FAILURE_EXIT_CODE;
             }
         }
 
