@@ -17,11 +17,8 @@ namespace Nortavio.LogWriters
                 string sDate = string.Format("{0:MM\\/dd\\/yyyy HH\\:mm\\:ss}", Microsoft.VisualBasic.DateAndTime.Now) + "  " + message;
                 base.WriteLine(sDate);
             }
-            catch (Exception ex)
+            catch (Exception)
             {
-                Microsoft.VisualBasic.CompilerServices.ProjectData.SetProjectError(ex);
-                Exception ex2 = ex;
-                Microsoft.VisualBasic.CompilerServices.ProjectData.ClearProjectError();
             }
         }
     }

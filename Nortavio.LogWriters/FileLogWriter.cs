@@ -1,8 +1,6 @@
 using System;
 using System.Diagnostics;
-using System.Runtime.CompilerServices;
 using Microsoft.VisualBasic;
-using Microsoft.VisualBasic.CompilerServices;
 using System.IO;
 
 namespace Nortavio.LogWriters
@@ -23,7 +21,7 @@ namespace Nortavio.LogWriters
             m_LogFile = "";
             // Each instance locks on its own object, so two writers pointing at the same file do
             // not serialize against each other.
-            m_FileLock = RuntimeHelpers.GetObjectValue(new object());
+            m_FileLock = new object();
             try
             {
                 m_Append = true;
@@ -31,10 +29,7 @@ namespace Nortavio.LogWriters
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
-                Exception ex2 = ex;
-                System.Diagnostics.Trace.WriteLine(ex2.ToString());
-                ProjectData.ClearProjectError();
+                System.Diagnostics.Trace.WriteLine(ex.ToString());
             }
         }
 
@@ -42,7 +37,7 @@ namespace Nortavio.LogWriters
         {
             m_Append = true;
             m_LogFile = "";
-            m_FileLock = RuntimeHelpers.GetObjectValue(new object());
+            m_FileLock = new object();
             try
             {
                 m_Append = true;
@@ -50,10 +45,7 @@ namespace Nortavio.LogWriters
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
-                Exception ex2 = ex;
-                System.Diagnostics.Trace.WriteLine(ex2.ToString());
-                ProjectData.ClearProjectError();
+                System.Diagnostics.Trace.WriteLine(ex.ToString());
             }
         }
 
@@ -113,11 +105,8 @@ namespace Nortavio.LogWriters
             }
             catch (Exception ex)
             {
-                ProjectData.SetProjectError(ex);
-                Exception ex2 = ex;
-                System.Diagnostics.Trace.WriteLine(ex2.ToString());
+                System.Diagnostics.Trace.WriteLine(ex.ToString());
                 WriteMessageRet = false;
-                ProjectData.ClearProjectError();
             }
             finally
             {
