@@ -14,8 +14,8 @@ namespace Nortavio.LogWriters
             {
                 // Slashes and colons are escaped so they print as written instead of taking the
                 // current culture's date and time separators.
-                string sDate = string.Format("{0:MM\\/dd\\/yyyy HH\\:mm\\:ss}", Microsoft.VisualBasic.DateAndTime.Now) + "  " + message;
-                base.WriteLine(sDate);
+                string sLine = string.Format("{0:MM\\/dd\\/yyyy HH\\:mm\\:ss}", Microsoft.VisualBasic.DateAndTime.Now) + "  " + message;
+                base.WriteLine(sLine);
             }
             catch (Exception)
             {

@@ -72,7 +72,7 @@ namespace Nortavio.LogWriters
         {
             bool WriteMessageRet = default(bool);
             StreamWriter sWriter = null;
-            string sDate;
+            string sLine;
             try
             {
                 // A null or empty file name means logging is off, so the call returns false
@@ -88,12 +88,12 @@ namespace Nortavio.LogWriters
                     return WriteMessageRet;
                 }
                 // Example line: "03/05/2024 14:07:09  started", stamped before the lock is taken.
-                sDate = string.Format("{0:MM\\/dd\\/yyyy HH\\:mm\\:ss}", DateAndTime.Now) + "  " + msgStr;
+                sLine = string.Format("{0:MM\\/dd\\/yyyy HH\\:mm\\:ss}", DateAndTime.Now) + "  " + msgStr;
                 lock (m_FileLock)
                 {
                     // When AppendFile is false, this write truncates the file.
                     sWriter = new StreamWriter(m_LogFile, m_Append);
-                    sWriter.WriteLine(sDate);
+                    sWriter.WriteLine(sLine);
                     sWriter.Flush();
                     sWriter.Close();
                     sWriter = null;
