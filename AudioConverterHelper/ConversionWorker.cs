@@ -179,7 +179,7 @@ namespace AudioConverterHelper
                                         WasAborted = true;
                                         myProc.Kill();
                                     }
-                                    catch (Exception ex0)
+                                    catch (Exception)
                                     {
                                         // Likely a race condition ... process finished and there's nothing to kill
                                     }
