@@ -8,7 +8,7 @@ Imports Microsoft.VisualBasic.ApplicationServices
 Imports Xunit
 
 ''' <summary>
-''' The window's jobs, with frmMain and clsFileHandler joined by MyApplication_Startup. The settings
+''' What the window does, with frmMain and clsFileHandler joined by MyApplication_Startup. The settings
 ''' these tests change are put back afterwards.
 ''' </summary>
 Public Class WindowTests
