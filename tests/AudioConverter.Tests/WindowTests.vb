@@ -14,7 +14,8 @@ Imports Xunit
 Public Class WindowTests
   Implements IDisposable
 
-  Private Shared ReadOnly SettingKeys() As String = {"ProcessAudio", "MainLeft", "MainTop", "MainWidth", "MainHeight", "MainWinState"}
+  Private Shared ReadOnly SettingKeys() As String = {REG_KEY_PROCESS_AUDIO, REG_KEY_MAIN_LEFT, REG_KEY_MAIN_TOP,
+                                                     REG_KEY_MAIN_WIDTH, REG_KEY_MAIN_HEIGHT, REG_KEY_MAIN_STATE}
   Private Const Unset As String = "(unset)"
   Private ReadOnly m_SavedSettings As New Dictionary(Of String, String)
   Private ReadOnly m_Folder As String = NewFolder()
