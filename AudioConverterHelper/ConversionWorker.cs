@@ -126,25 +126,25 @@ namespace AudioConverterHelper
                         // The paths are wrapped in quotes so that spaces in them survive argument
                         // parsing. The fixed options ask for 8000 Hz, one channel, one-byte u-law
                         // samples.
-                        var fileList = new StringBuilder(500);
-                        fileList.Append('"');
-                        fileList.Append(SrcFile);
-                        fileList.Append('"');
-                        fileList.Append(" -V1 -1 -r8000 -c1 -U ");
-                        fileList.Append('"');
-                        fileList.Append(DstFile);
-                        fileList.Append('"');
+                        var soxArguments = new StringBuilder(500);
+                        soxArguments.Append('"');
+                        soxArguments.Append(SrcFile);
+                        soxArguments.Append('"');
+                        soxArguments.Append(" -V1 -1 -r8000 -c1 -U ");
+                        soxArguments.Append('"');
+                        soxArguments.Append(DstFile);
+                        soxArguments.Append('"');
                         // ProcessSettings is inserted unquoted and unescaped, so it may hold
                         // several options.
                         if (Strings.Len(AudioItem.ProcessSettings) > 0)
                         {
-                            fileList.Append(" ");
-                            fileList.Append(AudioItem.ProcessSettings);
+                            soxArguments.Append(" ");
+                            soxArguments.Append(AudioItem.ProcessSettings);
                         }
                         bool myFinished = false;
                         myProc = new Process();
                         myProc.StartInfo.FileName = AppPath;
-                        myProc.StartInfo.Arguments = fileList.ToString();
+                        myProc.StartInfo.Arguments = soxArguments.ToString();
                         myProc.StartInfo.CreateNoWindow = true;
                         myProc.StartInfo.RedirectStandardError = true;
                         myProc.StartInfo.UseShellExecute = false;
